@@ -1,8 +1,3 @@
-Imports System.IO
-Imports System.Security
-Imports System.Security.Policy
-Imports Xunit
-
 ' Starts the built launcher under mono as its users do and answers its message boxes with xdotool.
 ' All tests stay in this one class, so they never run in parallel.
 Public Class LauncherTests
