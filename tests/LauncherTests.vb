@@ -61,6 +61,7 @@ Public Class LauncherTests
             Assert.Contains("tester", title)
             Assert.Contains("http://localhost", title)
             launcher.Kill()
+            launcher.WaitForExit()
             Assert.Contains(Installer, launcher.StandardOutput.ReadToEnd())
         Finally
             If Not launcher.HasExited Then launcher.Kill()
