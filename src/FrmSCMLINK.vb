@@ -150,9 +150,6 @@ Public Class FrmSCMLINK
 
     Private Function GetEXE() As Object
         Dim strClass As String
-        Dim strDiv1 As String
-        Dim strPath As String
-        Dim strForm As Object
         Dim Path As String
 
 
@@ -161,25 +158,20 @@ Public Class FrmSCMLINK
         Try
             Path = "http://" + spServerIP
 
-            strPath = Path
-            strDiv1 = strPath
-
             Dim strHash As Hashtable
             strHash = New Hashtable
 
             strHash.Add("ID", spID)
             strHash.Add("PWD", "")
             strHash.Add("WEBURL", Path)
-            strHash.Add("DLLURL", strDiv1)
+            strHash.Add("DLLURL", Path)
 
             strClass = "CORESCM.MainMdiS"
 
             Dim objDll As System.Reflection.Assembly
             objDll = System.Reflection.Assembly.LoadFrom(spWebUrl + "/COREERPDLLSTART/" + "CORESCM.EXE")
 
-            strForm = objDll.CreateInstance(strClass, True, System.Reflection.BindingFlags.CreateInstance, Nothing, New Object(0) {strHash}, Nothing, Nothing)
-
-            Return strForm
+            Return objDll.CreateInstance(strClass, True, System.Reflection.BindingFlags.CreateInstance, Nothing, New Object(0) {strHash}, Nothing, Nothing)
 
         Catch ex As Exception
             Throw ex
