@@ -21,7 +21,7 @@ Public Class FrmSCMLINK
                 End
             End If
 
-            Dim work() As String = args(1).ToString.Split("|"c)
+            Dim work() As String = args(1).Split("|"c)
 
             spID = work(0)
             spServerIP = work(1)
@@ -32,7 +32,7 @@ Public Class FrmSCMLINK
 
 
         Catch ex As Exception
-            MsgBox(ex.Message.ToString, MsgBoxStyle.Information, Me.Text)
+            MsgBox(ex.Message, MsgBoxStyle.Information, Me.Text)
             Me.Close()
         Finally
             Me.Cursor = Cursors.Default
