@@ -72,7 +72,6 @@ Public Class FrmSCMLINK
 
     Private Function F_CasPool_Setting2() As Boolean
         Dim UniversalGroup As System.Security.Policy.UnionCodeGroup
-        Dim CoreErpLiteGroup As System.Security.Policy.CodeGroup
         Dim PolicyObjects As System.Collections.IEnumerator
         Dim MachSecPolicy As System.Security.Policy.PolicyLevel = Nothing
         Dim strCasName As String = "SCM" + spServerIP
@@ -97,8 +96,7 @@ Public Class FrmSCMLINK
             Loop
 
             If MachSecPolicy Is Nothing Then
-                Dim Ex1 As Exception = New Exception("Machine Policy를 찾을 수 없습니다. 닷넷 프레임웍 설치를 확인해 주세요")
-                Throw Ex1
+                Throw New Exception("Machine Policy를 찾을 수 없습니다. 닷넷 프레임웍 설치를 확인해 주세요")
             End If
 
             '-- ErpLiteMember의 보안 정책이 있는지 확인한다.
@@ -132,8 +130,7 @@ Public Class FrmSCMLINK
             UniversalGroup.Description = "코드에서 생성함"
 
             'this.SecurityMachPolicy 내의 codegroup의 자식요소로 설정,즉 존재하는 코드그룹의 하위코드 그룹 생성
-            CoreErpLiteGroup = GM1
-            CoreErpLiteGroup.AddChild(UniversalGroup)
+            GM1.AddChild(UniversalGroup)
 
             '권한을 설정하여준다.
             System.Security.SecurityManager.SavePolicy()
