@@ -45,14 +45,14 @@ Public Class FrmSCMLINK
             'CAS 인증을 설정해준다
             F_CasPool_Setting2()
 
-            Dim strForm As Form = GetEXE()
+            Dim objForm As Form = GetEXE()
 
-            If Not strForm Is Nothing Then
-                strForm.WindowState = FormWindowState.Maximized
+            If Not objForm Is Nothing Then
+                objForm.WindowState = FormWindowState.Maximized
                 Me.Hide()
                 Application.DoEvents()
                 Me.Cursor = Cursors.WaitCursor
-                strForm.ShowDialog()
+                objForm.ShowDialog()
             Else
                 MsgBox("메인폼 LOAD 실패", MsgBoxStyle.Information, Me.Text)
                 Exit Sub
@@ -155,20 +155,20 @@ Public Class FrmSCMLINK
         Try
             Path = "http://" + spServerIP
 
-            Dim strHash As Hashtable
-            strHash = New Hashtable
+            Dim objHash As Hashtable
+            objHash = New Hashtable
 
-            strHash.Add("ID", spID)
-            strHash.Add("PWD", "")
-            strHash.Add("WEBURL", Path)
-            strHash.Add("DLLURL", Path)
+            objHash.Add("ID", spID)
+            objHash.Add("PWD", "")
+            objHash.Add("WEBURL", Path)
+            objHash.Add("DLLURL", Path)
 
             strClass = "CORESCM.MainMdiS"
 
             Dim objDll As System.Reflection.Assembly
             objDll = System.Reflection.Assembly.LoadFrom(spWebUrl + "/COREERPDLLSTART/" + "CORESCM.EXE")
 
-            Return objDll.CreateInstance(strClass, True, System.Reflection.BindingFlags.CreateInstance, Nothing, New Object(0) {strHash}, Nothing, Nothing)
+            Return objDll.CreateInstance(strClass, True, System.Reflection.BindingFlags.CreateInstance, Nothing, New Object(0) {objHash}, Nothing, Nothing)
 
         Catch ex As Exception
             Throw ex
